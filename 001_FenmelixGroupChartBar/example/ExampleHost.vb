@@ -1,0 +1,34 @@
+Imports Act.Framework
+Imports Act.Framework.ComponentModel
+Imports Act.Framework.Groups
+Imports Fenmelix.Group_ChartBar.CustomComponent
+Imports Microsoft.Win32
+
+''' <summary>
+''' Example host: does the CRM host's part for a GroupChartBar bound to the group field named on the
+''' command line. Selecting a group moves the current group; "Set value" changes its field value.
+''' </summary>
+Module ExampleHost
+
+	Sub Main(ByVal Args As String())
+		Dim DatabasePath As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.groups")
+		' The host keeps the open database and the logged-on user in the current user's registry.
+		Registry.SetValue(Fenmelix.Group_ChartBar.cHostKey, "DatabasePath", DatabasePath)
+		Registry.SetValue(Fenmelix.Group_ChartBar.cHostKey, "UserName", Environment.UserName)
+		Dim Framework As New ActFramework
+		Framework.LogOn(DatabasePath, Environment.UserName)
+
+		Dim Form As New Form With {.Text = "Group ChartBar example", .ClientSize = New Size(300, 300)}
+		Dim GroupsList As New ListBox With {.Bounds = New Rectangle(10, 10, 200, 240), .DataSource = Framework.Groups}
+		Dim Bar As New GroupChartBar With {.Bounds = New Rectangle(240, 10, 40, 240), .DoNotMonitorField = False, .ShowPercent = True}
+		Bar.GroupFieldDescriptor = Framework.GetGroupField(Args(0))
+		Bar.GroupListComponent = New GroupListComponent
+		Dim NewValue As New TextBox With {.Bounds = New Rectangle(10, 262, 120, 20)}
+		Dim SetValue As New Button With {.Bounds = New Rectangle(140, 260, 70, 24), .Text = "Set value"}
+		AddHandler SetValue.Click, Sub() Bar.GroupFieldDescriptor.SetValue(CType(Form.BindingContext(Framework.Groups).Current, Group), NewValue.Text)
+		Form.Controls.AddRange(New Control() {GroupsList, Bar, NewValue, SetValue})
+		AddHandler Form.Load, Sub() Bar.GroupListComponent.Connect(Framework)
+		Application.Run(Form)
+	End Sub
+
+End Module
