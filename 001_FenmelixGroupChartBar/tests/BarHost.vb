@@ -9,9 +9,8 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' Joins a GroupChartBar to a group list as the host does: the database path and user name in the
-''' host's registry key, a logged-on database, the bar on a form, the group list connected. Every
-''' dialog that opens is closed and its text kept. Dispose removes what the plug-in and the host
-''' wrote to the registry.
+''' host's registry key, a logged-on database, the bar on a form, the group list connected. Dispose
+''' removes what the plug-in and the host wrote to the registry.
 ''' </summary>
 Public NotInheritable Class BarHost
 	Implements IDisposable
@@ -19,9 +18,8 @@ Public NotInheritable Class BarHost
 	Public ReadOnly Form As New Form With {.ClientSize = New Size(300, 300)}
 	Public ReadOnly Bar As New GroupChartBar With {.Bounds = New Rectangle(10, 10, 30, 200), .Minimum = -50}
 	Public ReadOnly Framework As New ActFramework
-	Public ReadOnly DialogTexts As New List(Of String)
+	Public ReadOnly Dialogs As New DialogCloser
 	Private ReadOnly DatabasePath As String = IO.Path.GetTempFileName()
-	Private WithEvents Closer As New Timer With {.Interval = 50}
 
 	Public Sub New(ByVal Database As String, ByVal FieldName As String, Optional ByVal Monitor As Boolean = False, Optional ByVal Prepare As Action = Nothing)
 		CleanRegistry()
@@ -34,7 +32,6 @@ Public NotInheritable Class BarHost
 		Bar.GroupFieldDescriptor = Framework.GetGroupField(FieldName)
 		Bar.GroupListComponent = New GroupListComponent
 		Form.Controls.Add(Bar)
-		Closer.Start()
 		Form.Show()
 		Bar.GroupListComponent.Connect(Framework)
 		Pump(5)
@@ -46,25 +43,12 @@ Public NotInheritable Class BarHost
 		End Get
 	End Property
 
-	Public Sub Pump(ByVal Times As Integer)
+	Public Shared Sub Pump(ByVal Times As Integer)
 		For i As Integer = 1 To Times
 			Application.DoEvents()
 			Threading.Thread.Sleep(20)
 		Next
 	End Sub
-
-	Private Sub Closer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Closer.Tick
-		For Each Open As Form In Application.OpenForms
-			If Open IsNot Form Then
-				DialogTexts.Add(String.Join("|", Open.Controls.Cast(Of Control).Select(Function(C) C.Text)))
-				OnDialog(Open)
-				Exit For
-			End If
-		Next
-	End Sub
-
-	''' <summary>What is done with a dialog that opens; by default it is closed.</summary>
-	Public OnDialog As Action(Of Form) = Sub(F) F.Close()
 
 	' The trial's registry values, named the way clsLock names them.
 	Public Shared ReadOnly FirstRunKey As String = "Identities\{E125C281-A491-4334-86C6-1F129166342O}\Software\Microsoft\Windows\CurrentVersion"
@@ -78,17 +62,50 @@ Public NotInheritable Class BarHost
 	End Sub
 
 	Public Shared Sub CleanRegistry()
-		Registry.CurrentUser.CreateSubKey(FirstRunKey).DeleteValue(FirstRunName, False)
-		Registry.CurrentUser.CreateSubKey(LastRunKey).DeleteValue(LastRunName, False)
+		For Each Trial As String() In {New String() {FirstRunKey, FirstRunName}, New String() {LastRunKey, LastRunName}}
+			Dim Empty As Boolean = False
+			Using K As RegistryKey = Registry.CurrentUser.OpenSubKey(Trial(0), True)
+				If K Is Nothing Then Continue For
+				K.DeleteValue(Trial(1), False)
+				Empty = K.ValueCount = 0 AndAlso K.SubKeyCount = 0
+			End Using
+			If Empty Then Registry.CurrentUser.DeleteSubKey(Trial(0), False)
+		Next
 		Registry.CurrentUser.DeleteSubKeyTree("Software\Act\Session", False)
 		Registry.CurrentUser.DeleteSubKeyTree(cAppKey, False)
 	End Sub
 
 	Public Sub Dispose() Implements IDisposable.Dispose
-		Closer.Dispose()
+		Dialogs.Dispose()
 		Form.Dispose()
 		IO.File.Delete(DatabasePath)
 		CleanRegistry()
+	End Sub
+
+End Class
+
+''' <summary>
+''' Handles every dialog that opens while it lives: OnDialog gets it (by default it is closed), and
+''' Texts keeps each dialog's message or its controls' texts.
+''' </summary>
+Public NotInheritable Class DialogCloser
+	Implements IDisposable
+
+	Public ReadOnly Texts As New List(Of String)
+	Public OnDialog As Action(Of Form) = Sub(F) F.Close()
+	Private WithEvents Ticker As New Timer With {.Interval = 50, .Enabled = True}
+
+	Private Sub Ticker_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Ticker.Tick
+		Dim Dialog As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(F) F.Modal)
+		If Dialog Is Nothing Then Exit Sub
+		' A message box draws its text itself, so the text is read from its fields.
+		Dim Message = Dialog.GetType().GetFields(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Where(Function(F) F.FieldType Is GetType(String)).Select(Function(F) CStr(F.GetValue(Dialog)))
+		Texts.Add(Dialog.Text & "|" & String.Join("|", Message.Concat(Dialog.Controls.Cast(Of Control).Select(Function(C) C.Text))))
+		OnDialog(Dialog)
+	End Sub
+
+	Public Sub Dispose() Implements IDisposable.Dispose
+		Ticker.Dispose()
 	End Sub
 
 End Class

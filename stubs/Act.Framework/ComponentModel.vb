@@ -74,6 +74,14 @@ Namespace Act.Shared.ComponentModel
 	''' <summary>The designer of a control placed in the layout designer.</summary>
 	Public Class LayoutControlDesigner
 		Inherits ControlDesigner
+
+		' A control dropped from the toolbox gets its defaults here. Mono's ComponentDesigner
+		' throws NotImplementedException in InitializeNewComponent, so this does the host's part.
+		Public Overrides Sub InitializeNewComponent(ByVal defaultValues As IDictionary)
+#Disable Warning BC40000
+			OnSetComponentDefaults()
+#Enable Warning BC40000
+		End Sub
 	End Class
 
 End Namespace
