@@ -4,13 +4,12 @@
 Namespace Act.Framework
 
 	''' <summary>
-	''' A database session: LogOn reads the groups and group fields of the database file.
+	''' A database session: LogOn reads the groups and group fields of the database file for the
+	''' user; this stand-in keeps no users, so any user name logs on.
 	''' </summary>
 	Public Class ActFramework
 		Private m_Fields As Groups.GroupFieldDescriptor()
 		Private m_Groups As New Groups.GroupList()
-		Private m_DatabasePath As String
-		Private m_CurrentUserName As String
 
 		Public Sub LogOn(ByVal DatabasePath As String, ByVal UserName As String)
 			Dim Lines As String() = IO.File.ReadAllLines(DatabasePath)
@@ -29,21 +28,7 @@ Namespace Act.Framework
 				Next
 				m_Groups.Add(G)
 			Next
-			m_DatabasePath = DatabasePath
-			m_CurrentUserName = UserName
 		End Sub
-
-		Public ReadOnly Property DatabasePath() As String
-			Get
-				Return m_DatabasePath
-			End Get
-		End Property
-
-		Public ReadOnly Property CurrentUserName() As String
-			Get
-				Return m_CurrentUserName
-			End Get
-		End Property
 
 		Public ReadOnly Property Groups() As Groups.GroupList
 			Get
