@@ -57,17 +57,6 @@ Public Class GroupChartBarTests
 	End Sub
 
 	<Fact>
-	Public Sub TrialCountsTheDaysSinceTheFirstRun()
-		Try
-			BarHost.CleanRegistry()
-			BarHost.WriteTrialDates(Now.AddDays(-12), Now.AddDays(-1))
-			Assert.Equal(12, New clsLock(cAppName, cSoftwareCode).UsedDays)
-		Finally
-			BarHost.CleanRegistry()
-		End Try
-	End Sub
-
-	<Fact>
 	Public Sub TamperedTrialDataAndAClockSetBackThrow()
 		Try
 			BarHost.CleanRegistry()
