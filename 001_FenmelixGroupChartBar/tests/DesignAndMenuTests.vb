@@ -58,8 +58,11 @@ Public Class DesignAndMenuTests
 			Dim Menu As ContextMenu = Nothing
 			' Mono's context menu runs a loop of its own while it is up; another thread takes it down.
 			Threading.ThreadPool.QueueUserWorkItem(Sub()
-													   Threading.Thread.Sleep(300)
-													   Menu = CType(GetType(GroupChartBar).GetProperty("ContextMenu1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Host.Bar), ContextMenu)
+													   ' Waits until the menu's window is up.
+													   Do
+														   Threading.Thread.Sleep(200)
+														   Menu = CType(GetType(GroupChartBar).GetProperty("ContextMenu1", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Host.Bar), ContextMenu)
+													   Loop While Menu Is Nothing OrElse GetType(Menu).GetField("Wnd", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Menu) Is Nothing
 													   Dim Tracker As Object = GetType(Menu).GetProperty("Tracker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Menu)
 													   Tracker.GetType().GetMethod("Deactivate", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Tracker, Nothing)
 												   End Sub)

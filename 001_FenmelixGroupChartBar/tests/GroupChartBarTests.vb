@@ -39,7 +39,7 @@ Public Class GroupChartBarTests
 			Assert.True(TimerOf(Host.Bar).Enabled)
 			Assert.Equal(1000, TimerOf(Host.Bar).Interval)
 			Host.Bar.GroupFieldDescriptor.SetValue(Host.Framework.Groups(0), "55")
-			Host.Pump(70)
+			Host.Pump(100)
 			Assert.Equal(55, Host.Bar.Value)
 		End Using
 	End Sub
@@ -49,7 +49,7 @@ Public Class GroupChartBarTests
 		Using Host As New BarHost(Database, "Score", Monitor:=True, Prepare:=Sub() BarHost.WriteTrialDates(Now.AddDays(-40), Now.AddDays(-1)))
 			Assert.Equal(0, Host.Bar.Value)
 			' The first tick finds the trial expired and stops the polling.
-			Host.Pump(70)
+			Host.Pump(100)
 			Assert.False(TimerOf(Host.Bar).Enabled)
 			Host.Manager.Position = 2
 			Assert.Equal(0, Host.Bar.Value)
