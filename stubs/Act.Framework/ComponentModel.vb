@@ -46,10 +46,7 @@ Namespace Act.Shared.ComponentModel
 	Public Class CustomControlAttribute
 		Inherits Attribute
 
-		Public ReadOnly Value As Boolean
-
 		Public Sub New(ByVal Value As Boolean)
-			Me.Value = Value
 		End Sub
 	End Class
 
@@ -58,10 +55,7 @@ Namespace Act.Shared.ComponentModel
 	Public Class TabableAttribute
 		Inherits Attribute
 
-		Public ReadOnly Value As Boolean
-
 		Public Sub New(ByVal Value As Boolean)
-			Me.Value = Value
 		End Sub
 	End Class
 
