@@ -40,7 +40,7 @@ Public Class Crypto
 
         ' Create streams for reading and writing.
         Dim br As New System.IO.BinaryReader(System.IO.File.OpenRead(PlainFilePath))
-        Dim fsTarget As System.IO.FileStream = System.IO.File.OpenWrite(EncryptedFilePath)
+        Dim fsTarget As System.IO.FileStream = System.IO.File.Create(EncryptedFilePath)
 
         ' Create and instance of a CryptoStream, the third parameter
         ' indicates an encryption operation.
@@ -81,7 +81,7 @@ Public Class Crypto
 
         ' Create streams for reading and writing.
         Dim br As New System.IO.BinaryReader(csDecrypt)
-        Dim bw As New System.IO.BinaryWriter(System.IO.File.OpenWrite(DecryptedFilePath))
+        Dim bw As New System.IO.BinaryWriter(System.IO.File.Create(DecryptedFilePath))
 
         Try
             ' Decrypt the data and write the plain text to the output stream.
@@ -89,9 +89,9 @@ Public Class Crypto
                 bytByte = br.ReadByte()
                 bw.Write(bytByte)
             Loop
-        Catch
-            ' An exception will occur when there is nothing more
-            ' to read from the input file stream.
+        Catch ex As System.IO.EndOfStreamException
+            ' This exception occurs when there is nothing more
+            ' to read from the input file stream; any other one is passed on.
             bw.Flush()
         End Try
 

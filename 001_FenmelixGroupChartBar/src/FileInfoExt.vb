@@ -15,7 +15,8 @@ Public Class FileInfoExt
 		Get
 			' Removes the directory, the extension and the separator. For example,
 			' "C:\Docs\report.pdf" gives "report".
-			Return m_fFile.FullName.Replace(m_fFile.DirectoryName, "").Replace(m_fFile.Extension, "").Replace(GetFolderSeparator(m_fFile.DirectoryName), "")
+			' A name without an extension keeps its name.
+			Return Replace(m_fFile.FullName.Replace(m_fFile.DirectoryName, ""), m_fFile.Extension, "").Replace(GetFolderSeparator(m_fFile.DirectoryName), "")
 		End Get
 	End Property
 	Public Sub Delete()

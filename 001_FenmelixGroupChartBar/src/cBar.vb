@@ -28,7 +28,7 @@ Public Property DoNotMonitorField() As Boolean
 
     ' Micro Future #2
     <Category("Appearance"), _
-    DefaultValue(True), _
+    DefaultValue(False), _
     Description("Whether or not to display the percentage.")> _
     Public Property ShowPercent() As Boolean
         Get
@@ -390,6 +390,8 @@ Public Property DoNotMonitorField() As Boolean
                 Negative2 = New Drawing2D.LinearGradientBrush(rect, m_Negativefill1, m_Negativefill2, Fill)
                 'and draw the color rectangles
                 e.FillRectangle(Negative2, rect)
+                Negative1.Dispose()
+                Negative2.Dispose()
 
             Case Ispos
                 Dim positive1 As New SolidBrush(m_Positivefill1)
@@ -397,6 +399,8 @@ Public Property DoNotMonitorField() As Boolean
                 positive2 = New Drawing2D.LinearGradientBrush(rect, m_Positivefill1, m_Positivefill2, Fill)
                 'draw the color rectangles
                 e.FillRectangle(positive2, rect)
+                positive1.Dispose()
+                positive2.Dispose()
         End Select
 
     End Sub
@@ -419,6 +423,7 @@ Public Property DoNotMonitorField() As Boolean
 
         edgeRect = ComputeAreaLeftEdge()
         e.FillRectangle(edgeBrush, edgeRect)
+        edgeBrush.Dispose()
     End Sub
 #End Region
 
@@ -428,13 +433,16 @@ Public Property DoNotMonitorField() As Boolean
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         MyBase.OnPaint(e)
 
+        ' A value of 0 with Maximum at 0 has no positive range to draw the bar in.
+        If Maximum = 0 And Value = 0 Then Exit Sub
+
         DrawFillComplete(e.Graphics) 'Draw the complete gradient fill
 
         If DrawEdges Then 'see if we should draw the edges
             DrawAllEdges(e.Graphics)
         End If
 
-        If ShowPercent Then 'see if we should draw the percentage
+        If ShowPercent And Maximum <> 0 Then 'see if we should draw the percentage (there is none of a zero maximum)
             DrawPercentText(e.Graphics)
         End If
 
@@ -466,11 +474,11 @@ Public Property DoNotMonitorField() As Boolean
             Case BarStyle.Vertical
 
                 Dim temp As Single
-                'temp is the position at the bottom of the chart
-                temp = Height - (Height * Value) / Maximum
+                'temp is the position of the bar's end away from the zero line
+                temp = PositiveHeight - (PositiveHeight * Value) / Maximum
 
                 'if the amount of space above the text is larger than the bottom of the chart, then..
-                If (Height * Value) / Maximum > stringDimension.Height + 10 Then
+                If (PositiveHeight * Value) / Maximum > stringDimension.Height + 10 Then
                     'make the position just below the bottom
                     yPosition = temp + 3
                 Else
@@ -487,7 +495,9 @@ Public Property DoNotMonitorField() As Boolean
         End Select
 
         'draw the string with a computed (from constants) scaling factor
-        e.DrawString(percent & "%", Font, New SolidBrush(ForeColor), (Width - stringDimension.Width) / 2 - xPointAdjust, yPosition - yPointAdjust)
+        Using TextBrush As New SolidBrush(ForeColor)
+            e.DrawString(percent & "%", Font, TextBrush, (Width - stringDimension.Width) / 2 - xPointAdjust, yPosition - yPointAdjust)
+        End Using
 
     End Sub
 #End Region

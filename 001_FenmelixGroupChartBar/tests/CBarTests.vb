@@ -39,6 +39,18 @@ Public Class CBarTests
 		Bar.Maximum = -5
 		Assert.Equal(0, Bar.Maximum)
 		Assert.Equal(0, Bar.Value)
+		' An empty range, or one with nothing above zero, still paints, percent text included.
+		Bar.ShowPercent = True
+		Dim Paint = Sub()
+						Using B As New Bitmap(20, 20)
+							Bar.DrawToBitmap(B, New Rectangle(0, 0, 20, 20))
+						End Using
+					End Sub
+		Paint()
+		Bar.Minimum = -30
+		Paint()
+		Bar.Value = -10
+		Paint()
 		Bar.Maximum = 60
 		Bar.Minimum = -30
 		Bar.Value = -80
@@ -79,13 +91,16 @@ Public Class CBarTests
 
 	<Fact>
 	Public Sub PercentTextIsDrawnOnlyWhenAskedFor()
-		Dim Dark = Function(B As Bitmap) Enumerable.Range(0, 40).Any(Function(X) Enumerable.Range(100, 30).Any(Function(Y) B.GetPixel(X, Y).GetBrightness() < 0.3))
+		Dim Dark = Function(B As Bitmap) Enumerable.Range(0, 40).Any(Function(X) Enumerable.Range(50, 30).Any(Function(Y) B.GetPixel(X, Y).GetBrightness() < 0.3))
 		Using B As Bitmap = Render(cBar.BarStyle.Vertical, 50, New Size(40, 200), ShowPercent:=True)
 			Assert.True(Dark(B))
 		End Using
 		Using B As Bitmap = Render(cBar.BarStyle.Vertical, 50, New Size(40, 200))
 			Assert.False(Dark(B))
 		End Using
+		' The designer keeps a ShowPercent that was turned on.
+		Dim Bar As New cBar With {.ShowPercent = True}
+		Assert.True(ComponentModel.TypeDescriptor.GetProperties(Bar)("ShowPercent").ShouldSerializeValue(Bar))
 	End Sub
 
 	<Fact>

@@ -15,6 +15,9 @@ Public Class SupportTests
 			Dim Data As Byte() = Enumerable.Range(0, 1000).Select(Function(I) CByte(I Mod 251)).ToArray()
 			IO.File.WriteAllBytes(Plain, Data)
 			Dim C As New Crypto
+			' Longer files already at both targets are replaced, not partly overwritten.
+			IO.File.WriteAllBytes(Secret, New Byte(2999) {})
+			IO.File.WriteAllBytes(Back, New Byte(2999) {})
 			C.EncryptFile(Plain, Secret)
 			Assert.NotEqual(Data, IO.File.ReadAllBytes(Secret))
 			C.DecryptFile(Secret, Back)
@@ -48,6 +51,7 @@ Public Class SupportTests
 		Assert.Null(F.GetDriveLetter)
 		Assert.Equal(Path, F.FullNameWithoutDriveLetter)
 		Assert.True(F.Exists)
+		Assert.Equal("README", New FileInfoExt(IO.Path.Combine(Folder, "README")).CoreFileName)
 		F.Delete()
 		Assert.False(New FileInfoExt(Path).Exists)
 		IO.Directory.Delete(Folder)

@@ -70,6 +70,8 @@ Public Class MyControlDesigner
 					Try
 						TXT = CType(DH.CreateComponent(GetType(System.Type).GetType("Act.UI.Designer.Controls.Label, Act.UI.Designer.Controls")), Act.UI.Designer.Controls.Label)
 					Catch
+						' Without the label there is nothing more to add; the field stays bound.
+						Exit Sub
 					End Try
 
 					' The changing and changed notifications around these edits let the designer
@@ -233,6 +235,8 @@ Public Class GroupChartBar
 	End Property
 
 	Private Sub Initialize()
+		' Removed first so that a reconnect does not add a second handler.
+		RemoveHandler BarRightClick, AddressOf RightClick
 		AddHandler BarRightClick, AddressOf RightClick
 	End Sub
 
@@ -290,7 +294,8 @@ Public Class GroupChartBar
 
 
 	Private Sub ShowMenu(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-		' The menu and its handlers are built fresh on every right-click.
+		' The menu and its handlers are built fresh on every right-click; the previous menu is disposed.
+		If Not ContextMenu1 Is Nothing Then ContextMenu1.Dispose()
 		ContextMenu1 = New ContextMenu()
 		mnuSep = New MenuItem()
 		mnuAbout = New MenuItem()
