@@ -53,6 +53,9 @@ namespace Prinelix.NeedleGauge
 				{
 					components.Dispose();
 				}
+				NeedlePath1.Dispose();
+				NeedlePath2.Dispose();
+				ExpandedNeedlePath.Dispose();
 			}
 			base.Dispose( disposing );
 		}
@@ -800,16 +803,20 @@ namespace Prinelix.NeedleGauge
 			Col1 = Color.FromArgb((int)(m_NeedleColor.R*dblShadeFactor),(int)(m_NeedleColor.G*dblShadeFactor),(int)(m_NeedleColor.B*dblShadeFactor));
 			// One half gets the full colour and the other the shaded colour. The halves swap at
 			// 45° and 225°, so the lit side changes as the needle crosses those angles.
+			SolidBrush Needle1 = new SolidBrush(Col1);
+			SolidBrush Needle2 = new SolidBrush(Col2);
 			if(dblAngle > 45 && dblAngle < 225)
 			{
-				G.FillPath(new SolidBrush(Col2),this.NeedlePath1);
-				G.FillPath(new SolidBrush(Col1),this.NeedlePath2);
+				G.FillPath(Needle2,this.NeedlePath1);
+				G.FillPath(Needle1,this.NeedlePath2);
 			}
 			else
 			{
-				G.FillPath(new SolidBrush(Col1),this.NeedlePath1);
-				G.FillPath(new SolidBrush(Col2),this.NeedlePath2);
+				G.FillPath(Needle1,this.NeedlePath1);
+				G.FillPath(Needle2,this.NeedlePath2);
 			}
+			Needle1.Dispose();
+			Needle2.Dispose();
 			if(!Licence.Licensed)
 			{
 				StringFormat SF = new StringFormat();
@@ -1229,11 +1236,12 @@ namespace Prinelix.NeedleGauge
 				}
 				this.CalcExtraHeight();
 				// The flag makes the Resize raised by SetHeight skip its own recalculation.
-				// ExtraHeight was computed just above, and the full repaint and needle update
-				// follow below.
+				// ExtraHeight was computed just above; the title placement for the new height,
+				// the full repaint and the needle update follow below.
 				this.SweepAngleChanging = true;
 				this.SetHeight();
 				this.SweepAngleChanging = false;
+				CalculateTitleTextRectangle();
 				this.Invalidate();
 				DrawNeedle();
 			}
@@ -1751,11 +1759,11 @@ namespace Prinelix.NeedleGauge
 			// Order matters here. The old needle's enlarged area is invalidated before the paths
 			// are recomputed, and the new paths afterwards. The other way round, the old needle
 			// would stay on screen.
-			this.Invalidate(new Region(ExpandedNeedlePath));
+			using(Region R = new Region(ExpandedNeedlePath)) this.Invalidate(R);
 			CalculateNeedlePaths();
 			CalculateExpandedNeedlePath();
-			this.Invalidate(new Region(NeedlePath1));
-			this.Invalidate(new Region(NeedlePath2));
+			using(Region R = new Region(NeedlePath1)) this.Invalidate(R);
+			using(Region R = new Region(NeedlePath2)) this.Invalidate(R);
 		}
 
 		private void CalculateNeedlePaths()
