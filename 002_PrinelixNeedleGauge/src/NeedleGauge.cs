@@ -623,16 +623,16 @@ namespace Prinelix.NeedleGauge
 					// 270°, a zone from 80 to 100 spans 171° to 225°.
 					double dblAngle1 = ((this.m_SweepAngle/(m_Max-m_Min))*dblStart)+dblSweepStart;
 					double dblAngle2 = ((this.m_SweepAngle/(m_Max-m_Min))*dblZoneEnd)+dblSweepStart;
-					double dblNeedleLengthRadians1 = dblAngle1/(double)57.29577951;
-					double dblNeedleLengthRadians2 = dblAngle2/(double)57.29577951;
-					pf1.X = (float)(dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter));
-					pf1.Y = (float)(dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter));
-					pf2.X = (float)(dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter));
-					pf2.Y = (float)(dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter));
-					pf4.X = (float)(dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter));
-					pf4.Y = (float)(dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter));
-					pf3.X = (float)(dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter));
-					pf3.Y = (float)(dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter));
+					double dblNeedleLengthRadians1 = dblAngle1/57.29577951;
+					double dblNeedleLengthRadians2 = dblAngle2/57.29577951;
+					pf1.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter);
+					pf1.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter);
+					pf2.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter);
+					pf2.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter);
+					pf4.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter);
+					pf4.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter);
+					pf3.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter);
+					pf3.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter);
 					// The outline runs from the start edge (inner to outer), along the outer arc,
 					// back down the end edge (outer to inner), then along the inner arc. FillPath
 					// closes the figure.
@@ -665,11 +665,11 @@ namespace Prinelix.NeedleGauge
 					Pen PI = new Pen(this.m_MinorIndexColor,this.m_MinorIndexThickness);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMinorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/(double)57.29577951;
-						double dblXPos1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter);
-						double dblYPos1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter);
-						double dblXPos2 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblMinorOuterDiameter);
-						double dblYPos2 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblMinorOuterDiameter);
+						double dblNeedleLengthRadians1 = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter;
+						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter;
+						double dblXPos2 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblMinorOuterDiameter;
+						double dblYPos2 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblMinorOuterDiameter;
 						G.DrawLine(PI,(float)dblXPos1,(float)dblYPos1,(float)dblXPos2,(float)dblYPos2);
 					}
 					PI.Dispose();
@@ -685,10 +685,10 @@ namespace Prinelix.NeedleGauge
 					SolidBrush SM = new SolidBrush(m_MinorIndexColor);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMinorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/(double)57.29577951;
-						double dblXPos1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter);
-						double dblYPos1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter);
-						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,(float)m_MinorIndexThickness,(float)m_MinorIndexThickness);
+						double dblNeedleLengthRadians1 = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter;
+						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter;
+						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,m_MinorIndexThickness,m_MinorIndexThickness);
 					}
 					SM.Dispose();
 				}
@@ -705,11 +705,11 @@ namespace Prinelix.NeedleGauge
 					Pen PI = new Pen(this.m_MajorIndexColor,this.m_MajorIndexThickness);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMajorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/(double)57.29577951;
-						double dblXPos1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter);
-						double dblYPos1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter);
-						double dblXPos2 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblMajorOuterDiameter);
-						double dblYPos2 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblMajorOuterDiameter);
+						double dblNeedleLengthRadians1 = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter;
+						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter;
+						double dblXPos2 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblMajorOuterDiameter;
+						double dblYPos2 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblMajorOuterDiameter;
 						G.DrawLine(PI,(float)dblXPos1,(float)dblYPos1,(float)dblXPos2,(float)dblYPos2);
 					}
 					PI.Dispose();
@@ -721,10 +721,10 @@ namespace Prinelix.NeedleGauge
 					SolidBrush SM = new SolidBrush(m_MajorIndexColor);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMajorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/(double)57.29577951;
-						double dblXPos1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter);
-						double dblYPos1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter);
-						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,(float)m_MajorIndexThickness,(float)m_MajorIndexThickness);
+						double dblNeedleLengthRadians1 = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter;
+						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter;
+						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,m_MajorIndexThickness,m_MajorIndexThickness);
 					}
 					SM.Dispose();
 				}
@@ -741,7 +741,7 @@ namespace Prinelix.NeedleGauge
 				double dblMajorIndexAtMajorIndexText = this.m_SweepAngle / dblMajorIndexAtAngle;
 				// The step is truncated to an integer, so labels are whole numbers counted up from
 				// (int)Minimum.
-				int intIndexIncrement = (int)((double)dblMaxMinDifference / (double)dblMajorIndexAtMajorIndexText);
+				int intIndexIncrement = (int)(dblMaxMinDifference / dblMajorIndexAtMajorIndexText);
 				int intIndexValue = (int)m_Min;
 				// Radius of the text arc is half the percentage of width: 70% of 240 gives 84 px.
 				double dblIndexTotal = (this.Width * (MajorIndexTextDiameterPct/(double)100/2));
@@ -751,9 +751,9 @@ namespace Prinelix.NeedleGauge
 					// Each label is centred on its point on the text arc by shifting it back half
 					// its measured size.
 					SizeF SF = G.MeasureString(intIndexValue.ToString(),this.m_MajorIndexTextFont);
-					double dblNeedleLengthRadians1 = d/(double)57.29577951;
-					double dblXPos1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians1)*dblIndexTotal);
-					double dblYPos1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians1)*dblIndexTotal);
+					double dblNeedleLengthRadians1 = d/57.29577951;
+					double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblIndexTotal;
+					double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblIndexTotal;
 					G.DrawString(intIndexValue.ToString(),this.m_MajorIndexTextFont,Bmit,(float)dblXPos1-(SF.Width / 2),(float)dblYPos1-(SF.Height/2));
 					intIndexValue += intIndexIncrement;
 				}
@@ -766,14 +766,14 @@ namespace Prinelix.NeedleGauge
 				float fltDiameter = (this.Width*(float)dblOuterArcDiameter);
 				Pen PenOut = new Pen(this.m_OuterArcColor,this.m_OuterArcThickness);
 				// Shifted by 180 for GDI+ arcs: a sweep start of -45 becomes 135, lower left.
-				G.DrawArc(PenOut,(float)(dblCentreX-(fltDiameter)),(float)(dblCentreY-(fltDiameter)),(float)fltDiameter*2,(float)fltDiameter*2,(float)dblSweepStart+180,(float)SweepAngle);
+				G.DrawArc(PenOut,(float)(dblCentreX-(fltDiameter)),(float)(dblCentreY-(fltDiameter)),fltDiameter*2,fltDiameter*2,(float)dblSweepStart+180,SweepAngle);
 				PenOut.Dispose();
 			}
 			if(this.m_InnerArcThickness > 0)
 			{
 				float fltDiameter = (this.Width*(float)dblInnerArcDiameter);
 				Pen PenIn = new Pen(this.m_InnerArcColor,this.m_InnerArcThickness);
-				G.DrawArc(PenIn,(float)(dblCentreX-fltDiameter),(float)(dblCentreY-fltDiameter),(float)fltDiameter*2,(float)fltDiameter*2,(float)dblSweepStart+180,(float)SweepAngle);
+				G.DrawArc(PenIn,(float)(dblCentreX-fltDiameter),(float)(dblCentreY-fltDiameter),fltDiameter*2,fltDiameter*2,(float)dblSweepStart+180,SweepAngle);
 				PenIn.Dispose();
 			}
 
@@ -907,7 +907,7 @@ namespace Prinelix.NeedleGauge
 				// Height follows width: Width/22*13 plus ExtraHeight, with the integer division
 				// done first. At width 240 this is 10*13 = 130, plus 105 for a circular dial with
 				// a sweep over 180, giving 235.
-				this.FixedHeight = (int)this.Width/22*13+(int)ExtraHeight;
+				this.FixedHeight = this.Width/22*13+(int)ExtraHeight;
 				this.Height = this.FixedHeight;
 				this.ResizingInternally = false;
 			}
@@ -1088,7 +1088,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Minimum to which Value can be set"),System.ComponentModel.DefaultValue((int)0)]
+		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Minimum to which Value can be set"),System.ComponentModel.DefaultValue(0)]
 		public int Minimum
 		{
 			get
@@ -1116,7 +1116,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Maximum to which Value can be set"),System.ComponentModel.DefaultValue((int)100)]
+		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Maximum to which Value can be set"),System.ComponentModel.DefaultValue(100)]
 		public int Maximum
 		{
 			get
@@ -1140,7 +1140,7 @@ namespace Prinelix.NeedleGauge
 		}
 
 
-		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Value between Minimum and Maximum where needle is pointing."),System.ComponentModel.DefaultValue((int)0)]
+		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Value between Minimum and Maximum where needle is pointing."),System.ComponentModel.DefaultValue(0)]
 		public int Value
 		{
 			get
@@ -1212,7 +1212,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 		
-		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Angle through which needle can move."),System.ComponentModel.DefaultValue((int)270)]
+		[System.ComponentModel.Category("Behavior"),System.ComponentModel.Description("Angle through which needle can move."),System.ComponentModel.DefaultValue(270)]
 		public int SweepAngle
 		{
 			get
@@ -1247,7 +1247,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Number of units between each Major Index."),System.ComponentModel.DefaultValue((int)10)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Number of units between each Major Index."),System.ComponentModel.DefaultValue(10)]
 		public int MajorIndexInterval
 		{
 			get
@@ -1266,7 +1266,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Number of units between each Minor Index. Set to 0 to not show Minor Index."),System.ComponentModel.DefaultValue((int)5)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Number of units between each Minor Index. Set to 0 to not show Minor Index."),System.ComponentModel.DefaultValue(5)]
 		public int MinorIndexInterval
 		{
 			get
@@ -1285,7 +1285,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Needle in pixels"),System.ComponentModel.DefaultValue((int)4)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Needle in pixels"),System.ComponentModel.DefaultValue(4)]
 		public int NeedleThickness
 		{
 			get
@@ -1308,7 +1308,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Major Index marks in pixels"),System.ComponentModel.DefaultValue((int)3)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Major Index marks in pixels"),System.ComponentModel.DefaultValue(3)]
 		public int MajorIndexThickness
 		{
 			get
@@ -1329,7 +1329,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Minor Index marks in pixels"),System.ComponentModel.DefaultValue((int)1)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of Minor Index marks in pixels"),System.ComponentModel.DefaultValue(1)]
 		public int MinorIndexThickness
 		{
 			get
@@ -1350,7 +1350,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of outer arc in pixels. Set to 0 to not show index arc."),System.ComponentModel.DefaultValue((int)1)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of outer arc in pixels. Set to 0 to not show index arc."),System.ComponentModel.DefaultValue(1)]
 		public int OuterArcThickness
 		{
 			get
@@ -1371,7 +1371,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of inner arc in pixels. Set to 0 to not show index arc."),System.ComponentModel.DefaultValue((int)0)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Thickness of inner arc in pixels. Set to 0 to not show index arc."),System.ComponentModel.DefaultValue(0)]
 		public int InnerArcThickness
 		{
 			get
@@ -1392,7 +1392,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the outer arc as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)88)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the outer arc as a percentage of the control's width"),System.ComponentModel.DefaultValue(88)]
 		public int OuterArcDiameterPct
 		{
 			get
@@ -1417,7 +1417,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the inner arc as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)70)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the inner arc as a percentage of the control's width"),System.ComponentModel.DefaultValue(70)]
 		public int InnerArcDiameterPct
 		{
 			get
@@ -1442,7 +1442,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the arc of Major Index text as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)70)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the arc of Major Index text as a percentage of the control's width"),System.ComponentModel.DefaultValue(70)]
 		public int MajorIndexTextDiameterPct
 		{
 			get
@@ -1467,7 +1467,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the major index marks as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)5)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the major index marks as a percentage of the control's width"),System.ComponentModel.DefaultValue(5)]
 		public int MajorIndexLengthPct
 		{
 			get
@@ -1492,7 +1492,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the minor index marks as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)3)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the minor index marks as a percentage of the control's width"),System.ComponentModel.DefaultValue(3)]
 		public int MinorIndexLengthPct
 		{
 			get
@@ -1517,7 +1517,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the hub as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)3)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The diameter of the hub as a percentage of the control's width"),System.ComponentModel.DefaultValue(3)]
 		public int HubDiameterPct
 		{
 			get
@@ -1543,7 +1543,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the needle as a percentage of the control's width"),System.ComponentModel.DefaultValue((int)44)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The length of the needle as a percentage of the control's width"),System.ComponentModel.DefaultValue(44)]
 		public int NeedleLengthPct
 		{
 			get
@@ -1568,7 +1568,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 		
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The vertical location of the TitleText as a percentage of the control's height"),System.ComponentModel.DefaultValue((int)30)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("The vertical location of the TitleText as a percentage of the control's height"),System.ComponentModel.DefaultValue(30)]
 		public int TitleTextVerticalLocationPct
 		{
 			get
@@ -1720,7 +1720,7 @@ namespace Prinelix.NeedleGauge
 			}
 		}
 
-		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Setting to true enhances drawing quality but may affect performance"),System.ComponentModel.DefaultValue((bool)true)]
+		[System.ComponentModel.Category("Appearance"),System.ComponentModel.Description("Setting to true enhances drawing quality but may affect performance"),System.ComponentModel.DefaultValue(true)]
 		public bool AntiAliasing
 		{
 			get
@@ -1742,10 +1742,10 @@ namespace Prinelix.NeedleGauge
 		/// </summary>
 		private double GetShadeFactor(double angle)
 		{
-			if(angle >= 45 && angle <= 135) return (double)(135- angle)/100;
-			else if (angle > 135 && angle <= 225) return (double)(100-(225-angle))/100*(double)0.9;
-			else if (angle < 45) return (double)(100-(45-angle))/100*(double)0.9;
-			return (double)(360-angle)/100;
+			if(angle >= 45 && angle <= 135) return (135- angle)/100;
+			else if (angle > 135 && angle <= 225) return (100-(225-angle))/100*0.9;
+			else if (angle < 45) return (100-(45-angle))/100*0.9;
+			return (360-angle)/100;
 		}
 
 		private void OnZoneChanged(object sender, System.EventArgs e)
@@ -1777,20 +1777,20 @@ namespace Prinelix.NeedleGauge
 			double dblNeedleLength = m_NeedleLengthPct/(double)100;
 			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblDas)+dblSweepStart;
 			double dblNeedleLengthX = (this.Width * dblNeedleLength);
-			double dblNeedleLengthRadians = dblAngle/(double)57.29577951;
-			double dblXPos = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX);
-			double dblYPos = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX);
+			double dblNeedleLengthRadians = dblAngle/57.29577951;
+			double dblXPos = dblCentreX-Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX;
+			double dblYPos = dblCentreY-Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX;
 			// This angle is perpendicular to the needle and offsets each edge by half the
 			// thickness. The integer division gives thicknesses 4 and 5 the same offset of 2.
-			double dblNeedleStartRadians = (dblAngle-90)/(double)57.29577951;
-			double dblNeedleStartX1 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleStartY1 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleStartX2 = dblCentreX+Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleStartY2 = dblCentreY+Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleEndX1 = dblXPos-Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleEndY1 = dblYPos-Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleEndX2 = dblXPos+Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
-			double dblNeedleEndY2 = dblYPos+Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)(m_NeedleThickness/2));
+			double dblNeedleStartRadians = (dblAngle-90)/57.29577951;
+			double dblNeedleStartX1 = dblCentreX-Math.Cos(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleStartY1 = dblCentreY-Math.Sin(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleStartX2 = dblCentreX+Math.Cos(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleStartY2 = dblCentreY+Math.Sin(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleEndX1 = dblXPos-Math.Cos(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleEndY1 = dblYPos-Math.Sin(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleEndX2 = dblXPos+Math.Cos(dblNeedleStartRadians)*(m_NeedleThickness/2);
+			double dblNeedleEndY2 = dblYPos+Math.Sin(dblNeedleStartRadians)*(m_NeedleThickness/2);
 			// Straight keeps the full width out to the tip's radius; the other style runs from the
 			// side at the hub straight to the tip. Each half is its own path so the two can be
 			// filled in different shades.
@@ -1828,22 +1828,22 @@ namespace Prinelix.NeedleGauge
 			// The redraw area is 2 px longer than the needle, 3 px wider on each side and starts 3
 			// px behind the hub, so it also covers the anti-aliased edges.
 			double dblNeedleLengthX = ((this.Width * dblNeedleLength)+2);
-			double dblNeedleLengthRadians = dblAngle/(double)57.29577951;
-			double dblXPos = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX);
-			double dblYPos = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX);
-			double dblNeedleStartRadians = (dblAngle-90)/(double)57.29577951;
+			double dblNeedleLengthRadians = dblAngle/57.29577951;
+			double dblXPos = dblCentreX-Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX;
+			double dblYPos = dblCentreY-Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX;
+			double dblNeedleStartRadians = (dblAngle-90)/57.29577951;
 			// The tip lies at centre minus cos/sin, so adding moves the base 3 px to the side away
 			// from the tip.
-			dblCentreX = dblCentreX + Convert.ToDouble(Math.Cos(dblNeedleLengthRadians)*3);
-			dblCentreY = dblCentreY + Convert.ToDouble(Math.Sin(dblNeedleLengthRadians)*3);
-			double dblNeedleStartX1 = dblCentreX+Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleStartY1 = dblCentreY+Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleStartX2 = dblCentreX-Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleStartY2 = dblCentreY-Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleEndX1 = dblXPos-Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleEndY1 = dblYPos-Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleEndX2 = dblXPos+Convert.ToDouble(Math.Cos(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
-			double dblNeedleEndY2 = dblYPos+Convert.ToDouble(Math.Sin(dblNeedleStartRadians)*(double)((m_NeedleThickness/2)+3));
+			dblCentreX = dblCentreX + Math.Cos(dblNeedleLengthRadians)*3;
+			dblCentreY = dblCentreY + Math.Sin(dblNeedleLengthRadians)*3;
+			double dblNeedleStartX1 = dblCentreX+Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleStartY1 = dblCentreY+Math.Sin(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleStartX2 = dblCentreX-Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleStartY2 = dblCentreY-Math.Sin(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleEndX1 = dblXPos-Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleEndY1 = dblYPos-Math.Sin(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleEndX2 = dblXPos+Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
+			double dblNeedleEndY2 = dblYPos+Math.Sin(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
 			ExpandedNeedlePath.AddLine((float)dblNeedleStartX2,(float)dblNeedleStartY2,(float)dblNeedleEndX1,(float)dblNeedleEndY1);
 			ExpandedNeedlePath.AddLine((float)dblNeedleEndX1,(float)dblNeedleEndY1,(float)dblNeedleEndX2,(float)dblNeedleEndY2);
 			ExpandedNeedlePath.AddLine((float)dblNeedleEndX2,(float)dblNeedleEndY2,(float)dblNeedleStartX1,(float)dblNeedleStartY1);
