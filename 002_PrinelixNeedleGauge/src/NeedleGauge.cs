@@ -92,8 +92,8 @@ namespace Prinelix.NeedleGauge
 		private float m_Max = 100;
 		private float m_Value;
 		private float m_SweepAngle = 270;
-		private float m_MajorIndexRange = 10;
-		private float m_MinorIndexRange = 5;
+		private float m_MajorIndexInterval = 10;
+		private float m_MinorIndexInterval = 5;
 		private int m_NeedleThickness = 4;
 		private int m_MajorIndexThickness = 3;
 		private int m_MinorIndexThickness = 1;
@@ -155,8 +155,8 @@ namespace Prinelix.NeedleGauge
 			// always has the control's width as its diameter, whatever the height.
 			double dblCentreY = this.Width/2;
 			// These are radii as fractions of the width: 88% gives 0.44, so 105.6 px at width 240.
-			double dblOuterArcDiameter = OuterArcDiameterPct/(double)100/2;
-			double dblInnerArcDiameter = InnerArcDiameterPct/(double)100/2;
+			double dblOuterArcRadius = OuterArcDiameterPct/(double)100/2;
+			double dblInnerArcRadius = InnerArcDiameterPct/(double)100/2;
 			double dblMajorIndexLength = MajorIndexLengthPct/(double)100;
 			double dblMinorIndexLength = MinorIndexLengthPct/(double)100;
 			Graphics G = e.Graphics;
@@ -608,8 +608,8 @@ namespace Prinelix.NeedleGauge
 			/////Zones
 			if(m_Zones.Count > 0)
 			{
-				double dblZoneOuterArcDiameter = (this.Width * dblOuterArcDiameter);
-				double dblZoneInnerArcDiameter = (this.Width * dblInnerArcDiameter);
+				double dblZoneOuterArcRadius = (this.Width * dblOuterArcRadius);
+				double dblZoneInnerArcRadius = (this.Width * dblInnerArcRadius);
 				PointF pf1 = new PointF(0,0);
 				PointF pf2 = new PointF(0,0);
 				PointF pf3 = new PointF(0,0);
@@ -623,25 +623,25 @@ namespace Prinelix.NeedleGauge
 					// 270°, a zone from 80 to 100 spans 171° to 225°.
 					double dblAngle1 = ((this.m_SweepAngle/(m_Max-m_Min))*dblStart)+dblSweepStart;
 					double dblAngle2 = ((this.m_SweepAngle/(m_Max-m_Min))*dblZoneEnd)+dblSweepStart;
-					double dblNeedleLengthRadians1 = dblAngle1/57.29577951;
-					double dblNeedleLengthRadians2 = dblAngle2/57.29577951;
-					pf1.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter);
-					pf1.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblZoneInnerArcDiameter);
-					pf2.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter);
-					pf2.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblZoneOuterArcDiameter);
-					pf4.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter);
-					pf4.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians2)*dblZoneInnerArcDiameter);
-					pf3.X = (float)(dblCentreX-Math.Cos(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter);
-					pf3.Y = (float)(dblCentreY-Math.Sin(dblNeedleLengthRadians2)*dblZoneOuterArcDiameter);
+					double dblRadians1 = dblAngle1/57.29577951;
+					double dblRadians2 = dblAngle2/57.29577951;
+					pf1.X = (float)(dblCentreX-Math.Cos(dblRadians1)*dblZoneInnerArcRadius);
+					pf1.Y = (float)(dblCentreY-Math.Sin(dblRadians1)*dblZoneInnerArcRadius);
+					pf2.X = (float)(dblCentreX-Math.Cos(dblRadians1)*dblZoneOuterArcRadius);
+					pf2.Y = (float)(dblCentreY-Math.Sin(dblRadians1)*dblZoneOuterArcRadius);
+					pf4.X = (float)(dblCentreX-Math.Cos(dblRadians2)*dblZoneInnerArcRadius);
+					pf4.Y = (float)(dblCentreY-Math.Sin(dblRadians2)*dblZoneInnerArcRadius);
+					pf3.X = (float)(dblCentreX-Math.Cos(dblRadians2)*dblZoneOuterArcRadius);
+					pf3.Y = (float)(dblCentreY-Math.Sin(dblRadians2)*dblZoneOuterArcRadius);
 					// The outline runs from the start edge (inner to outer), along the outer arc,
 					// back down the end edge (outer to inner), then along the inner arc. FillPath
 					// closes the figure.
 					ZonePath.AddLine(pf1,pf2);
 					// GDI+ measures arc angles clockwise from the right-pointing axis, while 0
 					// here points left, hence the 180° offset.
-					ZonePath.AddArc((float)(dblCentreX-dblZoneOuterArcDiameter),(float)(dblCentreY-dblZoneOuterArcDiameter),(float)(dblZoneOuterArcDiameter*2),(float)(dblZoneOuterArcDiameter*2),(float)dblAngle1-180,(float)(dblAngle2-dblAngle1));
+					ZonePath.AddArc((float)(dblCentreX-dblZoneOuterArcRadius),(float)(dblCentreY-dblZoneOuterArcRadius),(float)(dblZoneOuterArcRadius*2),(float)(dblZoneOuterArcRadius*2),(float)dblAngle1-180,(float)(dblAngle2-dblAngle1));
 					ZonePath.AddLine(pf3,pf4);
-					ZonePath.AddArc((float)(dblCentreX-dblZoneInnerArcDiameter),(float)(dblCentreY-dblZoneInnerArcDiameter),(float)(dblZoneInnerArcDiameter*2),(float)(dblZoneInnerArcDiameter*2),(float)dblAngle1-180,(float)(dblAngle2-dblAngle1));
+					ZonePath.AddArc((float)(dblCentreX-dblZoneInnerArcRadius),(float)(dblCentreY-dblZoneInnerArcRadius),(float)(dblZoneInnerArcRadius*2),(float)(dblZoneInnerArcRadius*2),(float)dblAngle1-180,(float)(dblAngle2-dblAngle1));
 					SolidBrush B = new SolidBrush(m_Zones[z].Color);
 					G.FillPath(B,ZonePath);
 					ZonePath.Dispose();
@@ -655,21 +655,21 @@ namespace Prinelix.NeedleGauge
 			{
 				// Angle between minor marks is sweep / (max - min) × interval. For example, 270 /
 				// 100 × 5 = 13.5°, which gives 21 marks from -45 to 225.
-				double dblMinorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MinorIndexRange);
+				double dblMinorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MinorIndexInterval);
 				if(m_IndexType == IndexTypes.Line)
 				{
-					double dblMinorOuterDiameter = (this.Width * dblOuterArcDiameter);
+					double dblMinorOuterRadius = (this.Width * dblOuterArcRadius);
 					// Line marks run inward from the outer arc radius by the mark length, a
 					// percentage of the full width (3% of 240 = 7.2 px).
-					double dblInnerDiameter = dblMinorOuterDiameter-(this.Width*dblMinorIndexLength);
+					double dblInnerRadius = dblMinorOuterRadius-(this.Width*dblMinorIndexLength);
 					Pen PI = new Pen(this.m_MinorIndexColor,this.m_MinorIndexThickness);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMinorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/57.29577951;
-						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter;
-						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter;
-						double dblXPos2 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblMinorOuterDiameter;
-						double dblYPos2 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblMinorOuterDiameter;
+						double dblRadians = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblRadians)*dblInnerRadius;
+						double dblYPos1 = dblCentreY-Math.Sin(dblRadians)*dblInnerRadius;
+						double dblXPos2 = dblCentreX-Math.Cos(dblRadians)*dblMinorOuterRadius;
+						double dblYPos2 = dblCentreY-Math.Sin(dblRadians)*dblMinorOuterRadius;
 						G.DrawLine(PI,(float)dblXPos1,(float)dblYPos1,(float)dblXPos2,(float)dblYPos2);
 					}
 					PI.Dispose();
@@ -678,16 +678,16 @@ namespace Prinelix.NeedleGauge
 				{
 					// Dots sit midway between the outer and inner arc radii. With 88% and 70% at
 					// width 240 that is 240 × (0.44 - 0.045) = 94.8 px from the centre.
-					double dblArcDiameter = (this.Width * (dblOuterArcDiameter-((dblOuterArcDiameter-dblInnerArcDiameter)/2)));
+					double dblArcRadius = (this.Width * (dblOuterArcRadius-((dblOuterArcRadius-dblInnerArcRadius)/2)));
 					// Integer division: an odd thickness is offset by its lower half, e.g. 3 gives
 					// 1.
 					double dblOffset = m_MinorIndexThickness/2;
 					SolidBrush SM = new SolidBrush(m_MinorIndexColor);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMinorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/57.29577951;
-						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter;
-						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter;
+						double dblRadians = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblRadians)*dblArcRadius;
+						double dblYPos1 = dblCentreY-Math.Sin(dblRadians)*dblArcRadius;
 						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,m_MinorIndexThickness,m_MinorIndexThickness);
 					}
 					SM.Dispose();
@@ -697,33 +697,33 @@ namespace Prinelix.NeedleGauge
 			///draw major index
 			if(this.m_MajorIndexThickness > 0)
 			{
-				double dblMajorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MajorIndexRange);
+				double dblMajorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MajorIndexInterval);
 				if(m_IndexType == IndexTypes.Line)
 				{
-					double dblMajorOuterDiameter = (this.Width * dblOuterArcDiameter);
-					double dblInnerDiameter = dblMajorOuterDiameter-(this.Width*dblMajorIndexLength);
+					double dblMajorOuterRadius = (this.Width * dblOuterArcRadius);
+					double dblInnerRadius = dblMajorOuterRadius-(this.Width*dblMajorIndexLength);
 					Pen PI = new Pen(this.m_MajorIndexColor,this.m_MajorIndexThickness);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMajorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/57.29577951;
-						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblInnerDiameter;
-						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblInnerDiameter;
-						double dblXPos2 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblMajorOuterDiameter;
-						double dblYPos2 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblMajorOuterDiameter;
+						double dblRadians = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblRadians)*dblInnerRadius;
+						double dblYPos1 = dblCentreY-Math.Sin(dblRadians)*dblInnerRadius;
+						double dblXPos2 = dblCentreX-Math.Cos(dblRadians)*dblMajorOuterRadius;
+						double dblYPos2 = dblCentreY-Math.Sin(dblRadians)*dblMajorOuterRadius;
 						G.DrawLine(PI,(float)dblXPos1,(float)dblYPos1,(float)dblXPos2,(float)dblYPos2);
 					}
 					PI.Dispose();
 				}
 				else if(m_IndexType == IndexTypes.Circles)
 				{
-					double dblArcDiameter = (this.Width * (dblOuterArcDiameter-((dblOuterArcDiameter-dblInnerArcDiameter)/2)));
+					double dblArcRadius = (this.Width * (dblOuterArcRadius-((dblOuterArcRadius-dblInnerArcRadius)/2)));
 					double dblOffset = m_MajorIndexThickness/2;
 					SolidBrush SM = new SolidBrush(m_MajorIndexColor);
 					for(double d=dblSweepStart;d<= dblEnd;d+= dblMajorIndexAtAngle)
 					{
-						double dblNeedleLengthRadians1 = d/57.29577951;
-						double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblArcDiameter;
-						double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblArcDiameter;
+						double dblRadians = d/57.29577951;
+						double dblXPos1 = dblCentreX-Math.Cos(dblRadians)*dblArcRadius;
+						double dblYPos1 = dblCentreY-Math.Sin(dblRadians)*dblArcRadius;
 						G.FillEllipse(SM,(float)dblXPos1-(float)dblOffset,(float)dblYPos1-(float)dblOffset,m_MajorIndexThickness,m_MajorIndexThickness);
 					}
 					SM.Dispose();
@@ -731,29 +731,29 @@ namespace Prinelix.NeedleGauge
 			}
 
 			///draw major index number
-			if(this.m_MajorIndexRange > 0 && this.m_ShowMajorIndexText)
+			if(this.m_MajorIndexInterval > 0 && this.m_ShowMajorIndexText)
 			{
-				double dblMajorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MajorIndexRange);
+				double dblMajorIndexAtAngle = (this.m_SweepAngle/(this.m_Max-this.m_Min)*this.m_MajorIndexInterval);
 				double dblMaxMinDifference = m_Max-m_Min;
 				// This is the number of intervals, (max-min)/interval; dividing the range by it
 				// again gives the value step between labels. For 0..100 with interval 10 there are
 				// 10 intervals and a step of 10, so labels 0, 10 … 100 sit at -45, -18 … 225.
-				double dblMajorIndexAtMajorIndexText = this.m_SweepAngle / dblMajorIndexAtAngle;
+				double dblMajorIntervals = this.m_SweepAngle / dblMajorIndexAtAngle;
 				// The step is truncated to an integer, so labels are whole numbers counted up from
 				// (int)Minimum.
-				int intIndexIncrement = (int)(dblMaxMinDifference / dblMajorIndexAtMajorIndexText);
+				int intIndexIncrement = (int)(dblMaxMinDifference / dblMajorIntervals);
 				int intIndexValue = (int)m_Min;
 				// Radius of the text arc is half the percentage of width: 70% of 240 gives 84 px.
-				double dblIndexTotal = (this.Width * (MajorIndexTextDiameterPct/(double)100/2));
+				double dblIndexTextRadius = (this.Width * (MajorIndexTextDiameterPct/(double)100/2));
 				SolidBrush Bmit = new SolidBrush(m_MajorIndexTextColor);
 				for(double d=dblSweepStart;d<= dblEnd;d+= dblMajorIndexAtAngle)
 				{
 					// Each label is centred on its point on the text arc by shifting it back half
 					// its measured size.
 					SizeF SF = G.MeasureString(intIndexValue.ToString(),this.m_MajorIndexTextFont);
-					double dblNeedleLengthRadians1 = d/57.29577951;
-					double dblXPos1 = dblCentreX-Math.Cos(dblNeedleLengthRadians1)*dblIndexTotal;
-					double dblYPos1 = dblCentreY-Math.Sin(dblNeedleLengthRadians1)*dblIndexTotal;
+					double dblRadians = d/57.29577951;
+					double dblXPos1 = dblCentreX-Math.Cos(dblRadians)*dblIndexTextRadius;
+					double dblYPos1 = dblCentreY-Math.Sin(dblRadians)*dblIndexTextRadius;
 					G.DrawString(intIndexValue.ToString(),this.m_MajorIndexTextFont,Bmit,(float)dblXPos1-(SF.Width / 2),(float)dblYPos1-(SF.Height/2));
 					intIndexValue += intIndexIncrement;
 				}
@@ -763,17 +763,17 @@ namespace Prinelix.NeedleGauge
 			///Index arcs
 			if(this.m_OuterArcThickness > 0)
 			{
-				float fltDiameter = (this.Width*(float)dblOuterArcDiameter);
+				float fltRadius = (this.Width*(float)dblOuterArcRadius);
 				Pen PenOut = new Pen(this.m_OuterArcColor,this.m_OuterArcThickness);
 				// Shifted by 180 for GDI+ arcs: a sweep start of -45 becomes 135, lower left.
-				G.DrawArc(PenOut,(float)(dblCentreX-(fltDiameter)),(float)(dblCentreY-(fltDiameter)),fltDiameter*2,fltDiameter*2,(float)dblSweepStart+180,SweepAngle);
+				G.DrawArc(PenOut,(float)(dblCentreX-(fltRadius)),(float)(dblCentreY-(fltRadius)),fltRadius*2,fltRadius*2,(float)dblSweepStart+180,SweepAngle);
 				PenOut.Dispose();
 			}
 			if(this.m_InnerArcThickness > 0)
 			{
-				float fltDiameter = (this.Width*(float)dblInnerArcDiameter);
+				float fltRadius = (this.Width*(float)dblInnerArcRadius);
 				Pen PenIn = new Pen(this.m_InnerArcColor,this.m_InnerArcThickness);
-				G.DrawArc(PenIn,(float)(dblCentreX-fltDiameter),(float)(dblCentreY-fltDiameter),fltDiameter*2,fltDiameter*2,(float)dblSweepStart+180,SweepAngle);
+				G.DrawArc(PenIn,(float)(dblCentreX-fltRadius),(float)(dblCentreY-fltRadius),fltRadius*2,fltRadius*2,(float)dblSweepStart+180,SweepAngle);
 				PenIn.Dispose();
 			}
 
@@ -790,10 +790,10 @@ namespace Prinelix.NeedleGauge
 			}
 
 			///Needle
-			double dblDas = m_Value-m_Min;
+			double dblValueFromMin = m_Value-m_Min;
 			// Needle angle is sweep/(max-min) × (value-min) + start. Value 50 on 0..100 over 270°
 			// gives 90, straight up.
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblDas)+dblSweepStart;
+			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
 			Color Col1;
 			Color Col2;
 			double dblShadeFactor = GetShadeFactor(dblAngle);
@@ -849,33 +849,33 @@ namespace Prinelix.NeedleGauge
 
 		private void CalcExtraHeight()
 		{
-			float TempSaveEH = ExtraHeight;
+			float OldExtraHeight = ExtraHeight;
 			// Integer division truncates before the multiply: width 240 gives 240/11 = 21, times 5
 			// = 105.
-			double TempHPi = this.Width / 11 * 5;
+			double MaxExtraHeight = this.Width / 11 * 5;
 
 			if(m_SweepAngle > 180)
 			{
-				double TempRadAngle;
+				double AngleRadians;
 				if(m_Shape == Shapes.Rectangular)
 				{
 					// A rectangular dial with a sweep over 180 only needs room for the part of the
 					// scale that dips below the centre. For 270 that is sin(45°)·105 ≈ 74 at width
 					// 240. A circular dial always adds the full 105 so the whole circle fits.
-					TempRadAngle = (((this.m_SweepAngle-180)/2)/57.29578f);
-					ExtraHeight = (float)(Math.Sin(TempRadAngle)*TempHPi);
+					AngleRadians = (((this.m_SweepAngle-180)/2)/57.29578f);
+					ExtraHeight = (float)(Math.Sin(AngleRadians)*MaxExtraHeight);
 				}
 				else
 				{
-					TempRadAngle = 1.57079630f;
-					ExtraHeight = (float)(Math.Sin(TempRadAngle)*TempHPi);
+					AngleRadians = 1.57079630f;
+					ExtraHeight = (float)(Math.Sin(AngleRadians)*MaxExtraHeight);
 				}
 			}
 			else
 			{
 				ExtraHeight = 0;
 			}
-			if(this.ExtraHeight != TempSaveEH)
+			if(this.ExtraHeight != OldExtraHeight)
 			{
 				this.Invalidate();
 			}
@@ -1252,7 +1252,7 @@ namespace Prinelix.NeedleGauge
 		{
 			get
 			{
-				return (int)this.m_MajorIndexRange;
+				return (int)this.m_MajorIndexInterval;
 			}
 			set
 			{
@@ -1260,7 +1260,7 @@ namespace Prinelix.NeedleGauge
 				// routine always advance by a positive angle.
 				if(value > 0)
 				{
-					m_MajorIndexRange = value;
+					m_MajorIndexInterval = value;
 					this.Invalidate();
 				}
 			}
@@ -1271,7 +1271,7 @@ namespace Prinelix.NeedleGauge
 		{
 			get
 			{
-				return (int)this.m_MinorIndexRange;
+				return (int)this.m_MinorIndexInterval;
 			}
 			set
 			{
@@ -1279,7 +1279,7 @@ namespace Prinelix.NeedleGauge
 				// setting MinorIndexThickness to 0.
 				if(value > 0)
 				{
-					m_MinorIndexRange = value;
+					m_MinorIndexInterval = value;
 					this.Invalidate();
 				}
 			}
@@ -1770,16 +1770,16 @@ namespace Prinelix.NeedleGauge
 		{
 			NeedlePath1.Reset();
 			NeedlePath2.Reset();
-			double dblDas = m_Value-m_Min;
+			double dblValueFromMin = m_Value-m_Min;
 			double dblSweepStart = (180-m_SweepAngle)/2;
 			double dblCentreX = this.Width/2;
 			double dblCentreY = this.Width/2;
 			double dblNeedleLength = m_NeedleLengthPct/(double)100;
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblDas)+dblSweepStart;
+			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
 			double dblNeedleLengthX = (this.Width * dblNeedleLength);
-			double dblNeedleLengthRadians = dblAngle/57.29577951;
-			double dblXPos = dblCentreX-Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX;
-			double dblYPos = dblCentreY-Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX;
+			double dblNeedleRadians = dblAngle/57.29577951;
+			double dblXPos = dblCentreX-Math.Cos(dblNeedleRadians)*dblNeedleLengthX;
+			double dblYPos = dblCentreY-Math.Sin(dblNeedleRadians)*dblNeedleLengthX;
 			// This angle is perpendicular to the needle and offsets each edge by half the
 			// thickness. The integer division gives thicknesses 4 and 5 the same offset of 2.
 			double dblNeedleStartRadians = (dblAngle-90)/57.29577951;
@@ -1819,23 +1819,23 @@ namespace Prinelix.NeedleGauge
 		private void CalculateExpandedNeedlePath()
 		{
 			ExpandedNeedlePath.Reset();
-			double dblDas = m_Value-m_Min;
+			double dblValueFromMin = m_Value-m_Min;
 			double dblSweepStart = (180-m_SweepAngle)/2;
 			double dblCentreX = this.Width/2;
 			double dblCentreY = this.Width/2;
 			double dblNeedleLength = m_NeedleLengthPct/(double)100;
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblDas)+dblSweepStart;
+			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
 			// The redraw area is 2 px longer than the needle, 3 px wider on each side and starts 3
 			// px behind the hub, so it also covers the anti-aliased edges.
 			double dblNeedleLengthX = ((this.Width * dblNeedleLength)+2);
-			double dblNeedleLengthRadians = dblAngle/57.29577951;
-			double dblXPos = dblCentreX-Math.Cos(dblNeedleLengthRadians)*dblNeedleLengthX;
-			double dblYPos = dblCentreY-Math.Sin(dblNeedleLengthRadians)*dblNeedleLengthX;
+			double dblNeedleRadians = dblAngle/57.29577951;
+			double dblXPos = dblCentreX-Math.Cos(dblNeedleRadians)*dblNeedleLengthX;
+			double dblYPos = dblCentreY-Math.Sin(dblNeedleRadians)*dblNeedleLengthX;
 			double dblNeedleStartRadians = (dblAngle-90)/57.29577951;
 			// The tip lies at centre minus cos/sin, so adding moves the base 3 px to the side away
 			// from the tip.
-			dblCentreX = dblCentreX + Math.Cos(dblNeedleLengthRadians)*3;
-			dblCentreY = dblCentreY + Math.Sin(dblNeedleLengthRadians)*3;
+			dblCentreX = dblCentreX + Math.Cos(dblNeedleRadians)*3;
+			dblCentreY = dblCentreY + Math.Sin(dblNeedleRadians)*3;
 			double dblNeedleStartX1 = dblCentreX+Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
 			double dblNeedleStartY1 = dblCentreY+Math.Sin(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
 			double dblNeedleStartX2 = dblCentreX-Math.Cos(dblNeedleStartRadians)*((m_NeedleThickness/2)+3);
