@@ -13,20 +13,18 @@ Public Class cBar
 
     End Sub
 
-    ' Micro Future #1
-    Private m_Monitor As Boolean = True
+    Private m_DoNotMonitor As Boolean = True
     <Editor("System.Windows.Forms.Design.FileNameEditor, System.Design", GetType(System.Drawing.Design.UITypeEditor))> _
 <Category("Behavior"), Description("Indicates whether the bound field is permanently monitored to adjust the bar value.")> _
 Public Property DoNotMonitorField() As Boolean
         Get
-            Return m_Monitor
+            Return m_DoNotMonitor
         End Get
         Set(ByVal value As Boolean)
-            m_Monitor = value
+            m_DoNotMonitor = value
         End Set
     End Property
 
-    ' Micro Future #2
     <Category("Appearance"), _
     DefaultValue(False), _
     Description("Whether or not to display the percentage.")> _
@@ -276,8 +274,6 @@ Public Property DoNotMonitorField() As Boolean
     ''' <returns>The rectangle representing the fill portion of the chartbar</returns>
     ''' <remarks>This method must be called before calls to ComputeArea*Edge are made</remarks>
     Private Function ComputeAreaFill() As System.Drawing.RectangleF
-        Dim IsPos As Boolean = True
-
         Select Case isPositive
             Case False
 
@@ -294,7 +290,7 @@ Public Property DoNotMonitorField() As Boolean
                         If length = 0 Then length = 1
                         Return New System.Drawing.RectangleF(0, startPoint, Width, length)
                 End Select
-            Case IsPos
+            Case True
                 'Check to see which style
                 Select Case Style
                     Case BarStyle.Horizontal
@@ -378,28 +374,23 @@ Public Property DoNotMonitorField() As Boolean
     ''' Draw the entire fill with gradient of the entire rectangle
     ''' </summary>
     Private Sub DrawFillComplete(ByVal e As Graphics)
-        Dim Ispos As Boolean = True
         Dim rect As System.Drawing.RectangleF 'our temporary rectangle from compute
         rect = ComputeAreaFill() 'compute the rectangle
 
         Select Case isPositive
             Case False
                 'First create the definitions of our brushes
-                Dim Negative1 As New SolidBrush(m_Negativefill1)
                 Dim Negative2 As Drawing2D.LinearGradientBrush
                 Negative2 = New Drawing2D.LinearGradientBrush(rect, m_Negativefill1, m_Negativefill2, Fill)
                 'and draw the color rectangles
                 e.FillRectangle(Negative2, rect)
-                Negative1.Dispose()
                 Negative2.Dispose()
 
-            Case Ispos
-                Dim positive1 As New SolidBrush(m_Positivefill1)
+            Case True
                 Dim positive2 As Drawing2D.LinearGradientBrush
                 positive2 = New Drawing2D.LinearGradientBrush(rect, m_Positivefill1, m_Positivefill2, Fill)
                 'draw the color rectangles
                 e.FillRectangle(positive2, rect)
-                positive1.Dispose()
                 positive2.Dispose()
         End Select
 
@@ -473,17 +464,17 @@ Public Property DoNotMonitorField() As Boolean
 
             Case BarStyle.Vertical
 
-                Dim temp As Single
-                'temp is the position of the bar's end away from the zero line
-                temp = PositiveHeight - (PositiveHeight * Value) / Maximum
+                Dim barEnd As Single
+                'barEnd is the position of the bar's end away from the zero line
+                barEnd = PositiveHeight - (PositiveHeight * Value) / Maximum
 
                 'if the amount of space above the text is larger than the bottom of the chart, then..
                 If (PositiveHeight * Value) / Maximum > stringDimension.Height + 10 Then
                     'make the position just below the bottom
-                    yPosition = temp + 3
+                    yPosition = barEnd + 3
                 Else
                     'otherwise put it just above the bottom
-                    yPosition = temp - 15
+                    yPosition = barEnd - 15
                 End If
 
                 Select Case BorderStyle
