@@ -68,7 +68,7 @@ Public Class MyControlDesigner
 			If Form.ShouldAddLabel And Not GroupChartBar.GroupFieldDescriptor Is Nothing And Not Control.Site Is Nothing Then
 				If Not DH Is Nothing Then
 					Try
-						TXT = CType(DH.CreateComponent(GetType(System.Type).GetType("Act.UI.Designer.Controls.Label, Act.UI.Designer.Controls")), Act.UI.Designer.Controls.Label)
+						TXT = CType(DH.CreateComponent(GetType(Act.UI.Designer.Controls.Label)), Act.UI.Designer.Controls.Label)
 					Catch
 						' Without the label there is nothing more to add; the field stays bound.
 						Exit Sub
