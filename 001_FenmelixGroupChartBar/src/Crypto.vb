@@ -198,25 +198,25 @@ Public Class Crypto
 #Region "ROT13 encryption"
     Public Function EncryptDecryptRot13(ByVal sInputText As String) As String
         'Description: Encrypts or decrypts an input string with ROT13.
-        Dim iLoop As Integer, sAsc As String
-        Dim sTemp As String
+        Dim iLoop As Integer, iAsc As Integer
+        Dim iTemp As Integer
         Dim sOutputtext As String
         For iLoop = 1 To sInputText.Length
-            sAsc = CStr(Asc(Mid(sInputText, iLoop, 1)))
-            If sAsc >= 65 And sAsc < 91 Then
-                sTemp = CStr(CInt(sAsc) + 13)
-                If sTemp >= 91 Then
-                    sTemp = CStr(CInt(sTemp) - 26)
+            iAsc = Asc(Mid(sInputText, iLoop, 1))
+            If iAsc >= 65 And iAsc < 91 Then
+                iTemp = iAsc + 13
+                If iTemp >= 91 Then
+                    iTemp = iTemp - 26
                 End If
-                sOutputtext = sOutputtext & Chr(CInt(sTemp))
-            ElseIf sAsc >= 97 And sAsc < 123 Then
-                sTemp = CStr(CInt(sAsc) + 13)
-                If sTemp >= 123 Then
-                    sTemp = CStr(CInt(sTemp) - 26)
+                sOutputtext = sOutputtext & Chr(iTemp)
+            ElseIf iAsc >= 97 And iAsc < 123 Then
+                iTemp = iAsc + 13
+                If iTemp >= 123 Then
+                    iTemp = iTemp - 26
                 End If
-                sOutputtext = sOutputtext & Chr(CInt(sTemp))
+                sOutputtext = sOutputtext & Chr(iTemp)
             Else
-                sOutputtext = sOutputtext & Chr(CInt(sAsc))
+                sOutputtext = sOutputtext & Chr(iAsc)
             End If
         Next
         Return sOutputtext
