@@ -791,9 +791,10 @@ namespace Prinelix.NeedleGauge
 
 			///Needle
 			double dblValueFromMin = m_Value-m_Min;
-			// Needle angle is sweep/(max-min) × (value-min) + start. Value 50 on 0..100 over 270°
-			// gives 90, straight up.
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
+			// Needle angle is sweep × (value-min)/(max-min) + start. Value 50 on 0..100 over 270°
+			// gives 90, straight up. Multiplying in double before the divide puts Maximum exactly at
+			// the sweep's end (225 for 270°), as the shading below needs.
+			double dblAngle = ((m_SweepAngle*dblValueFromMin)/(m_Max-m_Min))+dblSweepStart;
 			Color Col1;
 			Color Col2;
 			double dblShadeFactor = GetShadeFactor(dblAngle);
@@ -1775,7 +1776,7 @@ namespace Prinelix.NeedleGauge
 			double dblCentreX = this.Width/2;
 			double dblCentreY = this.Width/2;
 			double dblNeedleLength = m_NeedleLengthPct/(double)100;
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
+			double dblAngle = ((m_SweepAngle*dblValueFromMin)/(m_Max-m_Min))+dblSweepStart;
 			double dblNeedleLengthX = (this.Width * dblNeedleLength);
 			double dblNeedleRadians = dblAngle/57.29577951;
 			double dblXPos = dblCentreX-Math.Cos(dblNeedleRadians)*dblNeedleLengthX;
@@ -1824,7 +1825,7 @@ namespace Prinelix.NeedleGauge
 			double dblCentreX = this.Width/2;
 			double dblCentreY = this.Width/2;
 			double dblNeedleLength = m_NeedleLengthPct/(double)100;
-			double dblAngle = ((m_SweepAngle/(m_Max-m_Min))*dblValueFromMin)+dblSweepStart;
+			double dblAngle = ((m_SweepAngle*dblValueFromMin)/(m_Max-m_Min))+dblSweepStart;
 			// The redraw area is 2 px longer than the needle, 3 px wider on each side and starts 3
 			// px behind the hub, so it also covers the anti-aliased edges.
 			double dblNeedleLengthX = ((this.Width * dblNeedleLength)+2);

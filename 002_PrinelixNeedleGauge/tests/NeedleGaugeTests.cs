@@ -24,7 +24,7 @@ namespace Prinelix.NeedleGauge.Tests
 			using(GaugeHost host = new GaugeHost(new NeedleGauge { Width = 240, NeedleThickness = 6 }))
 			{
 				NeedleGauge g = host.Gauge;
-				Point up = DialPoint(g, 90, 60), lowerLeft = DialPoint(g, -45, 60);
+				Point up = DialPoint(g, 90, 60), lowerLeft = DialPoint(g, -45, 60), lowerRight = DialPoint(g, 225, 60);
 				g.Value = 50;
 				using(Bitmap b = host.Render())
 				{
@@ -36,6 +36,12 @@ namespace Prinelix.NeedleGauge.Tests
 				{
 					Assert.False(IsRed(b.GetPixel(up.X, up.Y)));
 					Assert.True(IsRed(b.GetPixel(lowerLeft.X, lowerLeft.Y)));
+				}
+				g.Value = 100;
+				using(Bitmap b = host.Render())
+				{
+					Assert.False(IsRed(b.GetPixel(up.X, up.Y)));
+					Assert.True(IsRed(b.GetPixel(lowerRight.X, lowerRight.Y)));
 				}
 			}
 		}
